@@ -194,7 +194,7 @@ Public Class wsmmonitoreo
                 Return ls_result_aux.Message
             End If
         Catch ex As Exception
-            ls_result_aux.Message = "false" & "|" & "Error recuperando última lectura de temperatura " & ex.Message.Trim()
+            ls_result_aux.Message = "false" & "|" & "Error recuperando última lectura de presion " & ex.Message.Trim()
             Return ls_result_aux.Message
         End Try
 
@@ -802,7 +802,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            If sc.Status = ServiceControllerStatus.Running Then
+                            If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Registro automático de presion atmosferica en el laboratorio de bajo alcance detenido correctamente"
                             Else
@@ -811,7 +811,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
-                            If sc.Status = ServiceControllerStatus.Stopped Then
+                            If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Registro automático de presion atmosferica en el laboratorio de bajo alcance encendido correctamente"
                             Else
@@ -942,7 +942,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            If sc.Status = ServiceControllerStatus.Running Then
+                            If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automático del higrotermometro del laboratorio de alto alcance detenido correctamente"
                             Else

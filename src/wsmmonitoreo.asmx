@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="wsmmonitoreo.asmx.vb" Class="wsmmmonitoreo.wsmmonitoreo" %>
