@@ -11,7 +11,7 @@ RUN=/tmp/wsmmmonitoreo-host
 export MONO_IOMAP=all LD_LIBRARY_PATH="$ROOT/stubs/native/bin${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 
 # Compilación: servicio y stand-ins
-dotnet build src/wsmmmonitoreo.vbproj -nologo -v q
+for p in src/wsmmmonitoreo.vbproj stubs/ADirectory/ADirectory.vbproj; do dotnet build "$p" -nologo -v q; done
 mkdir -p stubs/native/bin
 
 # PostgreSQL: clúster, rol, base de datos y esquema
@@ -37,16 +37,23 @@ http {
         listen 127.0.0.1:$PORT;
         location / {
             root $ROOT/src;
-            include /etc/nginx/fastcgi_params;
-            fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
-            fastcgi_param PATH_INFO "";
-            fastcgi_pass 127.0.0.1:$FASTCGI_PORT;
+            include $RUN/fastcgi.conf;
+        }
+        location /ADirectory/ {
+            root $ROOT/stubs;
+            include $RUN/fastcgi.conf;
         }
     }
 }
 EOF
-trap 'kill $(jobs -p) 2>/dev/null' EXIT
-fastcgi-mono-server4 --applications="/:$ROOT/src/" --socket="tcp:127.0.0.1:$FASTCGI_PORT" --printlog &
+cat > "$RUN/fastcgi.conf" <<EOF
+include /etc/nginx/fastcgi_params;
+fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
+fastcgi_param PATH_INFO "";
+fastcgi_pass 127.0.0.1:$FASTCGI_PORT;
+EOF
+trap 'kill $(jobs -p) 2>/dev/null' EXIT; trap 'exit 143' TERM INT
+fastcgi-mono-server4 --applications="/:$ROOT/src/,/ADirectory:$ROOT/stubs/ADirectory/" --socket="tcp:127.0.0.1:$FASTCGI_PORT" --printlog &
 nginx -c "$RUN/nginx.conf" -g 'daemon off;' &
 echo "Sirviendo http://127.0.0.1:$PORT/wsmmonitoreo.asmx"
 wait -n

@@ -1,0 +1,1 @@
+<%@ WebService Language="VB" CodeBehind="ServicioADirectory.vb" Class="ADirectory.ServicioADirectory" %>
