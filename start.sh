@@ -13,6 +13,7 @@ export MONO_IOMAP=all LD_LIBRARY_PATH="$ROOT/stubs/native/bin${LD_LIBRARY_PATH:+
 # Compilación: servicio y stand-ins
 for p in src/wsmmmonitoreo.vbproj stubs/ADirectory/ADirectory.vbproj; do dotnet build "$p" -nologo -v q; done
 mkdir -p stubs/native/bin
+for l in advapi32 kernel32; do gcc -shared -fPIC -o "stubs/native/bin/lib$l.so" "stubs/native/$l.c"; done
 
 # PostgreSQL: clúster, rol, base de datos y esquema
 pg_lsclusters -h | grep -q . || pg_createcluster 15 main
@@ -22,7 +23,7 @@ psql_pg() { runuser -u postgres -- psql -qtA "$@"; }
   psql_pg -c "CREATE ROLE monitoreo LOGIN PASSWORD 'monitoreo'"
 [ "$(psql_pg -c "SELECT 1 FROM pg_database WHERE datname = 'monitoreo'")" = 1 ] ||
   psql_pg -c "CREATE DATABASE monitoreo OWNER monitoreo"
-PGPASSWORD=monitoreo psql -q -h 127.0.0.1 -U monitoreo -d monitoreo -f wsm_cn_graficacondicionesambientales/schema.sql
+PGPASSWORD=monitoreo PGOPTIONS="-c client_min_messages=warning" psql -q -h 127.0.0.1 -U monitoreo -d monitoreo -f wsm_cn_graficacondicionesambientales/schema.sql
 
 # Servidor: mono-fastcgi-server4 detrás de nginx, ambos en 127.0.0.1
 rm -rf "$RUN"; mkdir -p "$RUN"

@@ -1,0 +1,44 @@
+''' <summary>
+''' STAND-IN del administrador de servicios de Windows del servidor remoto, que no se reconstruye:
+''' sustituye a System.ServiceProcess.ServiceController con los miembros que llama el servicio.
+''' Guarda el estado de cada par (máquina, servicio) mientras vive el proceso; al inicio, detenido.
+''' </summary>
+Public Class ServiceController
+
+    Private Shared ReadOnly go_Estados As New Dictionary(Of String, ServiceControllerStatus)
+    Private ReadOnly ms_Clave As String
+
+    Public Sub New(ps_Nombre As String, ps_Maquina As String)
+        ms_Clave = ps_Maquina & "\" & ps_Nombre
+    End Sub
+
+    Public ReadOnly Property Status As ServiceControllerStatus
+        Get
+            Dim lo_Estado As ServiceControllerStatus
+            SyncLock go_Estados
+                If Not go_Estados.TryGetValue(ms_Clave, lo_Estado) Then lo_Estado = ServiceControllerStatus.Stopped
+            End SyncLock
+            Return lo_Estado
+        End Get
+    End Property
+
+    Public Sub Start()
+        CambiaEstado(ServiceControllerStatus.Running)
+    End Sub
+
+    Public Sub [Stop]()
+        CambiaEstado(ServiceControllerStatus.Stopped)
+    End Sub
+
+    Private Sub CambiaEstado(po_Estado As ServiceControllerStatus)
+        SyncLock go_Estados
+            go_Estados(ms_Clave) = po_Estado
+        End SyncLock
+    End Sub
+
+End Class
+
+Public Enum ServiceControllerStatus
+    Stopped = 1
+    Running = 4
+End Enum
