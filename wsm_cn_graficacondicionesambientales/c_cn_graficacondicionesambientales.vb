@@ -36,16 +36,18 @@ Public Class c_cn_graficacondicionesambientales
 
     ''' <summary>
     ''' Lecturas de una magnitud del laboratorio entre dos fechas (incluidas), de un logger o de
-    ''' todos cuando ps_NoLog está vacío; con ps_Agregado devuelve ese cálculo sobre ellas.
+    ''' todos cuando ps_NoLog está vacío, de la columna corregida cuando pb_RealCorregida; con
+    ''' ps_Agregado devuelve ese cálculo sobre ellas.
     ''' </summary>
-    Private Function RecuperaLecturas(ps_Magnitud As String, ps_Columna As String, ps_IdLaboratorio As String, _
+    Private Function RecuperaLecturas(ps_Magnitud As String, pb_RealCorregida As Boolean, ps_IdLaboratorio As String, _
                                       ps_FechaInicial As String, ps_FechaFinal As String, ps_TipoMonitoreo As String, _
                                       ps_NoLog As String, ps_Error As String, _
                                       Optional ps_Agregado As String = Nothing, Optional ps_Condicion As String = "TRUE") As cEstructura.sResultDt
-        Dim ls_Sql As String = "SELECT no_log, fecha_hora, " & ps_Columna & " AS " & ps_Magnitud & " FROM lectura " & _
+        Dim ls_Columna As String = ps_Magnitud & If(pb_RealCorregida, "_corregida", "")
+        Dim ls_Sql As String = "SELECT no_log, fecha_hora, " & ls_Columna & " AS " & ps_Magnitud & " FROM lectura " & _
             "WHERE id_laboratorio = @id_laboratorio AND tipo_monitoreo = @tipo_monitoreo " & _
             "AND fecha_hora BETWEEN CAST(@fecha_inicial AS timestamp) AND CAST(@fecha_final AS timestamp) " & _
-            "AND (@no_log = '' OR no_log = @no_log) AND " & ps_Columna & " IS NOT NULL"
+            "AND (@no_log = '' OR no_log = @no_log) AND " & ls_Columna & " IS NOT NULL"
         If ps_Agregado Is Nothing Then
             ls_Sql &= " ORDER BY fecha_hora"
         Else
@@ -53,10 +55,6 @@ Public Class c_cn_graficacondicionesambientales
         End If
         Return EjecutaConsulta(ls_Sql, ps_Error, "id_laboratorio", ps_IdLaboratorio, "tipo_monitoreo", ps_TipoMonitoreo, _
                                "fecha_inicial", ps_FechaInicial, "fecha_final", ps_FechaFinal, "no_log", ps_NoLog)
-    End Function
-
-    Private Function Columna(ps_Magnitud As String, pb_RealCorregida As Boolean) As String
-        Return ps_Magnitud & If(pb_RealCorregida, "_corregida", "")
     End Function
 
     Private Function RecuperaUltimaLectura(ps_Magnitud As String, ps_IdLaboratorio As String) As cEstructura.sResultDt
@@ -69,20 +67,20 @@ Public Class c_cn_graficacondicionesambientales
     Public Function RecuperaTemperatura(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                         ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                         ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("temperatura", Columna("temperatura", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("temperatura", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "lecturas de temperatura")
     End Function
 
     Public Function RecuperaHumedad(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                     ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                     ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("humedad", Columna("humedad", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("humedad", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "lecturas de humedad")
     End Function
 
     Public Function RecuperaPresion(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                     ps_Idioma As String, ps_TipoMonitoreo As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("presion", "presion", ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("presion", False, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, "", "lecturas de presion")
     End Function
 
@@ -101,28 +99,28 @@ Public Class c_cn_graficacondicionesambientales
     Public Function RecuperaDesviacionEstandarTemperatura(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                                           ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                                           ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("temperatura", Columna("temperatura", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("temperatura", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "desviación estándar de temperatura", "stddev_samp({0}) AS desviacion_estandar")
     End Function
 
     Public Function RecuperaVariacionTemperatura(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                                  ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                                  ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("temperatura", Columna("temperatura", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("temperatura", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "variación de temperatura", "MAX({0}) - MIN({0}) AS variacion")
     End Function
 
     Public Function RecuperaPromedioTemperatura(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                                 ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                                 ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("temperatura", Columna("temperatura", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("temperatura", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "promedio de temperatura", "AVG({0}) AS promedio")
     End Function
 
     Public Function RecuperaDesviacionTemperaturaHorarioLaboral(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                                                 ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                                                 ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("temperatura", Columna("temperatura", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("temperatura", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "desviación de temperatura en horario laboral", _
                                 "stddev_samp({0}) AS desviacion_estandar", CONDICION_HORARIO_LABORAL)
     End Function
@@ -130,7 +128,7 @@ Public Class c_cn_graficacondicionesambientales
     Public Function RecuperaDesviacionTemperaturaHorarioNOLaboral(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                                                   ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                                                   ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("temperatura", Columna("temperatura", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("temperatura", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "desviación de temperatura en horario NO laboral", _
                                 "stddev_samp({0}) AS desviacion_estandar", "NOT (" & CONDICION_HORARIO_LABORAL & ")")
     End Function
@@ -138,28 +136,28 @@ Public Class c_cn_graficacondicionesambientales
     Public Function RecuperaDesviacionEstandarHumedad(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                                       ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                                       ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("humedad", Columna("humedad", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("humedad", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "desviación estándar de humedad", "stddev_samp({0}) AS desviacion_estandar")
     End Function
 
     Public Function RecuperaVariacionHumedad(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                              ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                              ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("humedad", Columna("humedad", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("humedad", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "variación de humedad", "MAX({0}) - MIN({0}) AS variacion")
     End Function
 
     Public Function RecuperaPromedioHumedad(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                             ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                             ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("humedad", Columna("humedad", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("humedad", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "promedio de humedad", "AVG({0}) AS promedio")
     End Function
 
     Public Function RecuperaDesviacionHumedadHorarioLaboral(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                                             ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                                             ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("humedad", Columna("humedad", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("humedad", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "desviación de humedad en horario laboral", _
                                 "stddev_samp({0}) AS desviacion_estandar", CONDICION_HORARIO_LABORAL)
     End Function
@@ -167,7 +165,7 @@ Public Class c_cn_graficacondicionesambientales
     Public Function RecuperaDesviacionHumedadHorarioNOLaboral(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                                               ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                                               ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As cEstructura.sResultDt
-        Return RecuperaLecturas("humedad", Columna("humedad", pb_RealCorregida), ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
+        Return RecuperaLecturas("humedad", pb_RealCorregida, ps_IdLaboratorio, ps_FechaInicial, ps_FechaFinal, _
                                 ps_TipoMonitoreo, ps_NoLog, "desviación de humedad en horario NO laboral", _
                                 "stddev_samp({0}) AS desviacion_estandar", "NOT (" & CONDICION_HORARIO_LABORAL & ")")
     End Function
