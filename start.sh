@@ -13,7 +13,7 @@ export MONO_IOMAP=all LD_LIBRARY_PATH="$ROOT/stubs/native/bin${LD_LIBRARY_PATH:+
 # Compilación: servicio y stand-ins
 for p in src/wsmmmonitoreo.vbproj stubs/ADirectory/ADirectory.vbproj; do dotnet build "$p" -nologo -v q; done
 mkdir -p stubs/native/bin
-for l in advapi32 kernel32; do gcc -shared -fPIC -o "stubs/native/bin/lib$l.so" "stubs/native/$l.c"; done
+for l in advapi32 kernel32; do gcc -shared -fPIC -DCUENTAS="\"$ROOT/stubs/native/cuentas\"" -o "stubs/native/bin/lib$l.so" "stubs/native/$l.c"; done
 
 # PostgreSQL: clúster, rol, base de datos y esquema
 pg_lsclusters -h | grep -q . || pg_createcluster 15 main

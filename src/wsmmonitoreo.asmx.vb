@@ -576,7 +576,7 @@ Public Class wsmmonitoreo
         Dim sc As ServiceController
         Try
             'validar permisos para ejecutar aplicacion
-            Dim blnResult As Boolean = impersonateValidUser("usuario.servicio", "DOMINIO", "<password>")
+            Dim blnResult As Boolean = impersonateValidUser(ps_Usuario, "DOMINIO", ps_Contrasena)
             If (blnResult = True) Then
                 sc = New ServiceController("Monitoreo OnOff Humidificador produccion", "servidor.example")
                 ls_result.IsValid = True
@@ -594,6 +594,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automatico del Humidificador de produccion detenido correctamente"
@@ -603,6 +604,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start() ' controlador automatico del humidificador de produccion
+                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automatico del Humidificador de produccion iniciado correctamente"
@@ -644,7 +646,7 @@ Public Class wsmmonitoreo
         Dim sc As ServiceController
         Try
             'validar permisos para ejecutar aplicacion
-            Dim blnResult As Boolean = impersonateValidUser("usuario.servicio", "DOMINIO", "<password>")
+            Dim blnResult As Boolean = impersonateValidUser(ps_Usuario, "DOMINIO", ps_Contrasena)
             If (blnResult = True) Then
                 sc = New ServiceController("Monitoreo OnOff Humidificador AltAlc", "servidor.example")
                 ls_result.IsValid = True
@@ -664,6 +666,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automatico del Humidificador de alto alcance detenido correctamente"
@@ -673,6 +676,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
+                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automatico del Humidificador de alto alcance iniciado correctamente"
@@ -714,7 +718,7 @@ Public Class wsmmonitoreo
         Dim sc As ServiceController
         Try
             'validar permisos para ejecutar aplicacion
-            Dim blnResult As Boolean = impersonateValidUser("usuario.servicio", "DOMINIO", "<password>")
+            Dim blnResult As Boolean = impersonateValidUser(ps_Usuario, "DOMINIO", ps_Contrasena)
             If (blnResult = True) Then
                 sc = New ServiceController("Monitoreo Barómetro Alto Alcance", "servidor.example")
                 ls_result.IsValid = True
@@ -731,6 +735,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Registro automático de presion atmosferica en el laboratorio de alto alcance detenido correctamente"
@@ -740,6 +745,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
+                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Registro automático de presion atmosferica en el laboratorio de alto alcance encendido correctamente"
@@ -782,7 +788,7 @@ Public Class wsmmonitoreo
         Dim sc As ServiceController
         Try
             'validar permisos para ejecutar aplicacion
-            Dim blnResult As Boolean = impersonateValidUser("usuario.servicio", "DOMINIO", "<password>")
+            Dim blnResult As Boolean = impersonateValidUser(ps_Usuario, "DOMINIO", ps_Contrasena)
             If (blnResult = True) Then
                 sc = New ServiceController("Monitoreo Barómetro Bajo Alcance", "servidor.example")
                 ls_result.IsValid = True
@@ -802,6 +808,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Registro automático de presion atmosferica en el laboratorio de bajo alcance detenido correctamente"
@@ -811,6 +818,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
+                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Registro automático de presion atmosferica en el laboratorio de bajo alcance encendido correctamente"
@@ -852,7 +860,7 @@ Public Class wsmmonitoreo
         Dim sc As ServiceController
         Try
             'validar permisos para ejecutar aplicacion
-            Dim blnResult As Boolean = impersonateValidUser("usuario.servicio", "DOMINIO", "<password>")
+            Dim blnResult As Boolean = impersonateValidUser(ps_Usuario, "DOMINIO", ps_Contrasena)
             If (blnResult = True) Then
                 sc = New ServiceController("Monitoreo Barómetro Producción", "servidor.example")
                 ls_result.IsValid = True
@@ -872,6 +880,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Registro automático de presion atmosferica en el laboratorio de Producción detenido correctamente"
@@ -881,6 +890,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
+                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Registro automático de presion atmosferica en el laboratorio de Producción encendido correctamente"
@@ -922,7 +932,7 @@ Public Class wsmmonitoreo
         Dim sc As ServiceController
         Try
             'validar permisos para ejecutar aplicacion
-            Dim blnResult As Boolean = impersonateValidUser("usuario.servicio", "DOMINIO", "<password>")
+            Dim blnResult As Boolean = impersonateValidUser(ps_Usuario, "DOMINIO", ps_Contrasena)
             If (blnResult = True) Then
                 sc = New ServiceController("Monitoreo Higrotermómetro Alto Alcance", "servidor.example")
                 ls_result.IsValid = True
@@ -942,6 +952,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automático del higrotermometro del laboratorio de alto alcance detenido correctamente"
@@ -951,6 +962,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
+                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automático del higrotermometro del laboratorio de alto alcance activado correctamente"
@@ -993,7 +1005,7 @@ Public Class wsmmonitoreo
         Dim sc As ServiceController
         Try
             'validar permisos para ejecutar aplicacion
-            Dim blnResult As Boolean = impersonateValidUser("usuario.servicio", "DOMINIO", "<password>")
+            Dim blnResult As Boolean = impersonateValidUser(ps_Usuario, "DOMINIO", ps_Contrasena)
             If (blnResult = True) Then
                 sc = New ServiceController("Monitoreo Higrotermómetro Bajo Alcance", "servidor.example")
                 ls_result.IsValid = True
@@ -1013,6 +1025,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automático del higrotermometro del laboratorio de bajo alcance detenido correctamente"
@@ -1022,6 +1035,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
+                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automático del higrotermometro del laboratorio de bajo alcance activado correctamente"
@@ -1063,7 +1077,7 @@ Public Class wsmmonitoreo
         Dim sc As ServiceController
         Try
             'validar permisos para ejecutar aplicacion
-            Dim blnResult As Boolean = impersonateValidUser("usuario.servicio", "DOMINIO", "<password>")
+            Dim blnResult As Boolean = impersonateValidUser(ps_Usuario, "DOMINIO", ps_Contrasena)
             If (blnResult = True) Then
                 sc = New ServiceController("Monitoreo Higrotermómetro Producción", "servidor.example")
                 ls_result.IsValid = True
@@ -1083,6 +1097,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automático del higrotermometro del laboratorio de Producción detenido correctamente"
@@ -1092,6 +1107,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
+                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automático del higrotermometro del laboratorio de Producción activado correctamente"
@@ -1133,7 +1149,7 @@ Public Class wsmmonitoreo
         Dim sc As ServiceController
         Try
             'validar permisos para ejecutar aplicacion
-            Dim blnResult As Boolean = impersonateValidUser("usuario.servicio", "DOMINIO", "<password>")
+            Dim blnResult As Boolean = impersonateValidUser(ps_Usuario, "DOMINIO", ps_Contrasena)
             If (blnResult = True) Then
                 sc = New ServiceController("Monitoreo Registro lecturas", "servidor.example")
                 ls_result.IsValid = True
@@ -1153,6 +1169,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automático del validador de lecturas  detenido correctamente"
@@ -1162,6 +1179,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
+                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automático del validador de lecturas  activado correctamente"
@@ -1205,6 +1223,7 @@ Public Class wsmmonitoreo
                 If DuplicateToken(tokenHandle, 2, dupeTokenHandle) <> 0 Then
                     Dim newId As New WindowsIdentity(dupeTokenHandle)
                     impersonationContext = newId.Impersonate()
+                    newId.Dispose()
                     If Not impersonationContext Is Nothing Then
                         dupe = True
                     End If
@@ -1221,6 +1240,7 @@ Public Class wsmmonitoreo
     End Function
     Private Sub undoImpersonation()
         impersonationContext.Undo()
+        impersonationContext.Dispose()
     End Sub
 
 End Class

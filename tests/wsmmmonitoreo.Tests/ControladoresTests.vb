@@ -1,7 +1,8 @@
 Public Class ControladoresTests
 
-    Private Function Controlador(ps_Operacion As String, pi_RetVal As Integer) As String
-        Return JsonConvert.DeserializeObject(Of String)(CStr(CallByName(New wsmmonitoreo(), ps_Operacion, CallType.Method, "es", "", "u", "p", pi_RetVal, False)))
+    ' Con la cuenta de stubs/native/cuentas, salvo que se pase otra contraseña
+    Private Function Controlador(ps_Operacion As String, pi_RetVal As Integer, Optional ps_Contrasena As String = "Secreto1") As String
+        Return JsonConvert.DeserializeObject(Of String)(CStr(CallByName(New wsmmonitoreo(), ps_Operacion, CallType.Method, "es", "", "jperez", ps_Contrasena, pi_RetVal, False)))
     End Function
 
     <Fact>
@@ -11,6 +12,12 @@ Public Class ControladoresTests
         Assert.Matches("^true\|1\|.*activado$", Controlador("ControladorHumidificadorProduccion", 0))
         Assert.Matches("^true\|0\|.*detenido correctamente$", Controlador("ControladorHumidificadorProduccion", 1))
         Assert.Matches("^true\|0\|.*desactivado$", Controlador("ControladorHumidificadorProduccion", 0))
+    End Sub
+
+    <Fact>
+    Public Sub Controlador_ConCredencialesInvalidasNoEnciende()
+        Assert.StartsWith("false|0|Permiso denegado", Controlador("ControladorHumidificadorAltoAlcance", 1, "otra"))
+        Assert.Matches("^true\|0\|.*desactivado$", Controlador("ControladorHumidificadorAltoAlcance", 0))
     End Sub
 
     <Theory>
