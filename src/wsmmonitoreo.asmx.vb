@@ -19,6 +19,8 @@ Public Class wsmmonitoreo
 
     Dim LOGON32_LOGON_INTERACTIVE As Integer = 2
     Dim LOGON32_PROVIDER_DEFAULT As Integer = 0
+    ' Espera máxima a que un servicio llegue al estado pedido tras Start/Stop
+    Dim ESPERA_ESTADO_SERVICIO As New TimeSpan(0, 0, 30)
 
     Dim impersonationContext As WindowsImpersonationContext
 
@@ -594,7 +596,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automatico del Humidificador de produccion detenido correctamente"
@@ -604,7 +606,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start() ' controlador automatico del humidificador de produccion
-                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Running, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automatico del Humidificador de produccion iniciado correctamente"
@@ -666,7 +668,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automatico del Humidificador de alto alcance detenido correctamente"
@@ -676,7 +678,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
-                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Running, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automatico del Humidificador de alto alcance iniciado correctamente"
@@ -735,7 +737,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Registro automático de presion atmosferica en el laboratorio de alto alcance detenido correctamente"
@@ -745,7 +747,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
-                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Running, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Registro automático de presion atmosferica en el laboratorio de alto alcance encendido correctamente"
@@ -808,7 +810,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Registro automático de presion atmosferica en el laboratorio de bajo alcance detenido correctamente"
@@ -818,7 +820,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
-                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Running, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Registro automático de presion atmosferica en el laboratorio de bajo alcance encendido correctamente"
@@ -880,7 +882,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Registro automático de presion atmosferica en el laboratorio de Producción detenido correctamente"
@@ -890,7 +892,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
-                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Running, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Registro automático de presion atmosferica en el laboratorio de Producción encendido correctamente"
@@ -952,7 +954,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automático del higrotermometro del laboratorio de alto alcance detenido correctamente"
@@ -962,7 +964,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
-                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Running, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automático del higrotermometro del laboratorio de alto alcance activado correctamente"
@@ -1025,7 +1027,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automático del higrotermometro del laboratorio de bajo alcance detenido correctamente"
@@ -1035,7 +1037,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
-                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Running, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automático del higrotermometro del laboratorio de bajo alcance activado correctamente"
@@ -1097,7 +1099,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automático del higrotermometro del laboratorio de Producción detenido correctamente"
@@ -1107,7 +1109,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
-                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Running, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automático del higrotermometro del laboratorio de Producción activado correctamente"
@@ -1169,7 +1171,7 @@ Public Class wsmmonitoreo
                         If sc.Status = ServiceControllerStatus.Running Then
                             'Stop the service if is running.
                             sc.Stop()
-                            sc.WaitForStatus(ServiceControllerStatus.Stopped, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Stopped, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Stopped Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "0" & "|" & "Controlador automático del validador de lecturas  detenido correctamente"
@@ -1179,7 +1181,7 @@ Public Class wsmmonitoreo
                             End If
                         ElseIf sc.Status = ServiceControllerStatus.Stopped Then
                             sc.Start()
-                            sc.WaitForStatus(ServiceControllerStatus.Running, New TimeSpan(0, 0, 30))
+                            sc.WaitForStatus(ServiceControllerStatus.Running, ESPERA_ESTADO_SERVICIO)
                             If sc.Status = ServiceControllerStatus.Running Then
                                 ls_result.IsValid = True
                                 ls_result.Message = "true" & "|" & "1" & "|" & "Controlador automático del validador de lecturas  activado correctamente"
