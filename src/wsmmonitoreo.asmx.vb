@@ -423,7 +423,7 @@ Public Class wsmmonitoreo
     Public Function RecuperaDesviacionHumedadHorarioNOLaboral(ps_IdLaboratorio As String, ps_FechaInicial As String, ps_FechaFinal As String, _
                                                             ps_Idioma As String, ps_TipoMonitoreo As String, pb_RealCorregida As Boolean, _
                                                             ps_NoLog As String, ps_Usuario As String, pb_IsMovil As Boolean) As String
-        Dim lo_Negocios As New wsm_Cn_GraficaCondicionesAmbientales.c_cn_graficacondicionesambientales
+        Dim lo_Negocios As New wsm_cn_graficacondicionesambientales.c_cn_graficacondicionesambientales
         Dim ls_result_aux As New cEstructura.sResultDt
         ls_result_aux = New cEstructura.sResultDt
         Try
@@ -488,7 +488,7 @@ Public Class wsmmonitoreo
     Function CreaActualizaSesionUsuario(Ps_DireccionIp As String, Ps_NombreHost As String, ps_usuario As String, _
                                         ps_idioma As String, ps_estructura As String, ps_accion As String, _
                                         ps_consecutivo As String, ps_mensaje As String) As cEstructura.sResult
-        Dim lo_Negocios As New wsm_Cn_GraficaCondicionesAmbientales.c_cn_graficacondicionesambientales
+        Dim lo_Negocios As New wsm_cn_graficacondicionesambientales.c_cn_graficacondicionesambientales
         Dim ls_result As New cEstructura.sResult
         ls_result = New cEstructura.sResult
         Try
