@@ -1217,7 +1217,7 @@ Public Class wsmmonitoreo
     Private Function impersonateValidUser(userName As String, domain As String, password As String) As Boolean
         Dim tokenHandle As New IntPtr(0)
         Dim dupeTokenHandle As New IntPtr(0)
-        Dim dupe As Boolean = False
+        Dim impersonated As Boolean = False
 
         If RevertToSelf() Then
             If LogonUserA(userName, domain, password, LOGON32_LOGON_INTERACTIVE, _
@@ -1227,7 +1227,7 @@ Public Class wsmmonitoreo
                     impersonationContext = newId.Impersonate()
                     newId.Dispose()
                     If Not impersonationContext Is Nothing Then
-                        dupe = True
+                        impersonated = True
                     End If
                 End If
             End If
@@ -1238,7 +1238,7 @@ Public Class wsmmonitoreo
         If Not tokenHandle.Equals(IntPtr.Zero) Then
             CloseHandle(tokenHandle)
         End If
-        Return dupe
+        Return impersonated
     End Function
     Private Sub undoImpersonation()
         impersonationContext.Undo()
